@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    Public Class FeedBackFormDto
+    End Class
+End Namespace
