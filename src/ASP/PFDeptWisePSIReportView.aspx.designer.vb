@@ -10,6 +10,7 @@ Namespace ASP
 <CompilerGlobalScope()>
 Public Class pf_pfdeptwisepsireportview_aspx
     Inherits Global.PF_PFDeptWisePSIReportView
+    Implements Global.System.Web.SessionState.IRequiresSessionState
 
     Private Shared __initialized As Boolean
     Private Shared __stringResource As Object
