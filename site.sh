@@ -26,7 +26,7 @@ start() {
     if ! runuser -u postgres -- psql -tAc "SELECT 1 FROM pg_database WHERE datname = '$DB'" | grep -q 1; then
         runuser -u postgres -- createdb -O $DB $DB
     fi
-    PGPASSWORD=$DB psql -h 127.0.0.1 -U $DB -d $DB -q -f src/App_Data/schema.sql
+    PGPASSWORD=$DB PGOPTIONS=--client-min-messages=warning psql -h 127.0.0.1 -U $DB -d $DB -q -f src/App_Data/schema.sql
     stop
     mkdir -p $RUN
     MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:$ROOT/src /socket=tcp:127.0.0.1:9000 > $RUN/fastcgi.log 2>&1 &
