@@ -29,7 +29,7 @@ start() {
     PGPASSWORD=$DB PGOPTIONS=--client-min-messages=warning psql -h 127.0.0.1 -U $DB -d $DB -q -f src/App_Data/schema.sql
     stop
     mkdir -p $RUN
-    MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:$ROOT/src /socket=tcp:127.0.0.1:9000 > $RUN/fastcgi.log 2>&1 &
+    nohup fastcgi-mono-server4 /applications=/:$ROOT/src /socket=tcp:127.0.0.1:9000 > $RUN/fastcgi.log 2>&1 &
     echo $! > $RUN/fastcgi.pid
     cat > $RUN/nginx.conf <<CONF
 pid $RUN/nginx.pid;

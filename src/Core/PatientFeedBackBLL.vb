@@ -10,10 +10,11 @@ Namespace Cylaza.Mediware.CAS.Core
             " WHERE f.FBC_TYPE = @type AND (COALESCE(@formCode, '') = '' OR f.FBC_CODE = @formCode) AND (COALESCE(@groupCode, '') = '' OR EXISTS (SELECT 1" &
             " FROM FB_ANSWER a JOIN FB_OPTION o ON o.PFC_CODE = a.PFC_CODE JOIN FB_SUBGROUP s ON s.SGC_CODE = o.SGC_CODE WHERE a.FBE_ID = e.FBE_ID AND s.GRC_CODE = @groupCode))"
         Private Const PageCountGroupBy As String = " GROUP BY f.FBC_CODE, f.FBC_FORMNAME ORDER BY f.FBC_FORMNAME"
+        Private Const InRange As String = " AND e.FBE_DATE BETWEEN @fromDate AND @toDate"
         Private Const InYear As String = " AND EXTRACT(YEAR FROM e.FBE_DATE) = CAST(@year AS integer)"
 
         Public Function GetDeptWisePSIReport(ByVal fromDate As Date, ByVal toDate As Date, ByVal type As String, ByVal groupCode As String, ByVal groupFlag As String, ByVal formCode As String, ByVal formFlag As String) As Data.DataTable
-            Return New ClassDbFunctions().GetDataTable(ReportColumns & ", ROUND(AVG(a.FBA_SCORE), 2) AS ""PSI""" & ReportFrom & " AND e.FBE_DATE BETWEEN @fromDate AND @toDate" & ReportGroupBy,
+            Return New ClassDbFunctions().GetDataTable(ReportColumns & ", ROUND(AVG(a.FBA_SCORE), 2) AS ""PSI""" & ReportFrom & InRange & ReportGroupBy,
                 New Dictionary(Of String, Object) From {{"type", type}, {"groupCode", groupCode}, {"groupFlag", groupFlag}, {"formCode", formCode}, {"formFlag", formFlag}, {"fromDate", fromDate}, {"toDate", toDate}})
         End Function
 
@@ -29,7 +30,7 @@ Namespace Cylaza.Mediware.CAS.Core
 
         ''' <summary>FBC_FORMNAME and FORMCOUNT, the filled-in forms of each form in the range.</summary>
         Public Function GetPageCount(ByVal formCode As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal groupCode As String, ByVal type As String) As Data.DataTable
-            Return New ClassDbFunctions().GetDataTable(PageCountSql & " AND e.FBE_DATE BETWEEN @fromDate AND @toDate" & PageCountGroupBy,
+            Return New ClassDbFunctions().GetDataTable(PageCountSql & InRange & PageCountGroupBy,
                 New Dictionary(Of String, Object) From {{"type", type}, {"groupCode", groupCode}, {"formCode", formCode}, {"fromDate", fromDate}, {"toDate", toDate}})
         End Function
 
