@@ -76,18 +76,18 @@ Partial Class PF_PFDeptWisePSIReportView
                     dtGrp = dv.ToTable(True, "GRC_DESC", "SGC_DESC")
                     For j = 0 To dtGrp.Rows.Count - 1
                         SubGroup.Rows.Add(dtGrp.Rows(j).Item(0).ToString(), dtGrp.Rows(j).Item(1).ToString(), _
-                                          _dt.Compute("Avg(JAN)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(FEB)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(MAR)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(APR)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                         _dt.Compute("Avg(MAY)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(JUN)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(JUL)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(AUG)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(SEP)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(OCT)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                         _dt.Compute("Avg(NOV)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"), _
-                                          _dt.Compute("Avg(DEC)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"))
+                                          _dt.Compute("Avg(JAN)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(FEB)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(MAR)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(APR)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                         _dt.Compute("Avg(MAY)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(JUN)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(JUL)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(AUG)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(SEP)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(OCT)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                         _dt.Compute("Avg(NOV)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"), _
+                                          _dt.Compute("Avg(DEC)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"))
                     Next
                     singleFusionChart = "<graph caption='PSI Charts' subcaption=''  xAxisName='Sub Groups' yAxisName='PSI' showNames='1' showValues='0' decimalPrecision='0' formatNumberScale='0'  " & FusionChartStyle & " >"
                     firstQ_dataset = "<dataset seriesName='January'>"
@@ -106,7 +106,7 @@ Partial Class PF_PFDeptWisePSIReportView
                     singleFusionChart = singleFusionChart & "<categories >"
                     Dim subGrpdr As DataRow
                     For Each subGrpdr In SubGroup.Rows
-                        singleFusionChart = singleFusionChart & "<category Label='" & StrConv(CType(subGrpdr.Item("SGC_DESC"), String), VbStrConv.Uppercase) & "'/>"
+                        singleFusionChart = singleFusionChart & "<category Label='" & HttpUtility.HtmlEncode(StrConv(CType(subGrpdr.Item("SGC_DESC"), String), VbStrConv.Uppercase)) & "'/>"
                         firstQ_dataset = firstQ_dataset & "<set value='" & subGrpdr.Item("JAN") & "' /> "
                         secondQ_dataset = secondQ_dataset & "<set value='" & subGrpdr.Item("FEB") & "' /> "
                         thirdQ_dataset = thirdQ_dataset & "<set value='" & subGrpdr.Item("MAR") & "' /> "
@@ -185,14 +185,14 @@ Partial Class PF_PFDeptWisePSIReportView
                     dtGrp = dv.ToTable(True, "GRC_DESC", "SGC_DESC")
                     For j = 0 To dtGrp.Rows.Count - 1
                         SubGroup.Rows.Add(dtGrp.Rows(j).Item(0).ToString(), dtGrp.Rows(j).Item(1).ToString(), _
-                                           _dt.Compute("Avg(PSI)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString & "'"))
+                                           _dt.Compute("Avg(PSI)", "GRC_DESC='" & dtGrp.Rows(j).Item(0).ToString.Replace("'", "''") & "' AND SGC_DESC='" & dtGrp.Rows(j).Item(1).ToString.Replace("'", "''") & "'"))
                     Next
                     singleFusionChart = "<graph caption='PSI Charts' subcaption=''  xAxisName='Sub Groups' yAxisName='PSI' showNames='1' showValues='0' decimalPrecision='0' formatNumberScale='0'  " & FusionChartStyle & " >"
                     dataset = "<dataset seriesName='Patient Satisfaction Index'>"
                     singleFusionChart = singleFusionChart & "<categories >"
                     Dim subGrpdr As DataRow
                     For Each subGrpdr In SubGroup.Rows
-                        singleFusionChart = singleFusionChart & "<category Label='" & StrConv(CType(subGrpdr.Item("SGC_DESC"), String), VbStrConv.Uppercase) & "'/>"
+                        singleFusionChart = singleFusionChart & "<category Label='" & HttpUtility.HtmlEncode(StrConv(CType(subGrpdr.Item("SGC_DESC"), String), VbStrConv.Uppercase)) & "'/>"
                         dataset = dataset & "<set value='" & subGrpdr.Item("PSI") & "' /> "
                     Next
                     singleFusionChart = singleFusionChart & "</categories>"
@@ -314,7 +314,7 @@ Partial Class PF_PFDeptWisePSIReportView
                 If (dtGroup.Rows.Count > 0) Then
                     grpCount = grpCount + 1
                     For Each grdr In dtGroup.Rows
-                        dtsubGrp = dt_singleChart.Select("GRC_DESC='" & grdr.Item("GRC_DESC") & "'", ("FBORDER ASC")).CopyToDataTable
+                        dtsubGrp = dt_singleChart.Select("GRC_DESC='" & grdr.Item("GRC_DESC").ToString.Replace("'", "''") & "'", ("FBORDER ASC")).CopyToDataTable
                         If (Request("TYPE") = "I") Then
                             sb.AppendLine("<tr  style='background-color:#BDAEAE; font-weight:bold;  font-size:16px;'>")
                             sb.AppendLine("<td  colspan='2'>" & CType(grdr.Item("GRC_DESC").ToString().ToUpper(), String) & "</td>")
@@ -327,7 +327,7 @@ Partial Class PF_PFDeptWisePSIReportView
                             dtsubGroup = dvsubGroup.ToTable(True, "SGC_DESC")
                             Dim subGrouprRow As DataRow
                             For Each subGrouprRow In dtsubGroup.Rows
-                                dtOpt = dtsubGrp.Select("SGC_DESC='" & subGrouprRow.Item("SGC_DESC") & "'").CopyToDataTable
+                                dtOpt = dtsubGrp.Select("SGC_DESC='" & subGrouprRow.Item("SGC_DESC").ToString.Replace("'", "''") & "'").CopyToDataTable
                                 If (Request("TYPE") = "I") Then
                                     sb.AppendLine("<tr  style='background-color:#dddddd; font-weight:bold; font-size:15px;'>")
                                     sb.AppendLine("<td> Sl# </td> ")
@@ -435,7 +435,7 @@ Partial Class PF_PFDeptWisePSIReportView
                 If (dtGroup.Rows.Count > 0) Then
                     ctrGrp = ctrGrp + 1
                     For Each grpRow In dtGroup.Rows
-                        dtsubGrp = dt.Select("GRC_DESC='" & grpRow.Item("GRC_DESC") & "'", ("FBORDER ASC")).CopyToDataTable
+                        dtsubGrp = dt.Select("GRC_DESC='" & grpRow.Item("GRC_DESC").ToString.Replace("'", "''") & "'", ("FBORDER ASC")).CopyToDataTable
                         If (Request("TYPE") = "I") Then
                             sb.AppendLine("<tr  style='background-color:#BDAEAE; font-weight:bold;  font-size:16px;'>")
                             sb.AppendLine("<td colspn='2' >" & CType(grpRow.Item("GRC_DESC").ToString().ToUpper(), String) & "</td>")
@@ -448,7 +448,7 @@ Partial Class PF_PFDeptWisePSIReportView
                             dtsubGroup = dvsubGroup.ToTable(True, "SGC_DESC")
                             Dim subGrouprRow As DataRow
                             For Each subGrouprRow In dtsubGroup.Rows
-                                dtOpt = dtsubGrp.Select("SGC_DESC='" & subGrouprRow.Item("SGC_DESC") & "'", "").CopyToDataTable
+                                dtOpt = dtsubGrp.Select("SGC_DESC='" & subGrouprRow.Item("SGC_DESC").ToString.Replace("'", "''") & "'", "").CopyToDataTable
                                 If (Request("TYPE") = "I") Then
                                     sb.AppendLine("<tr  style='background-color:#dddddd; font-weight:bold; font-size:15px;'>")
                                     sb.AppendLine("<td> Sl# </td> ")

@@ -14,6 +14,8 @@ Public Class PSIReportViewTests
             Insert(connection, "FB_GROUP", "XTG2", "Ward Services")
             Insert(connection, "FB_SUBGROUP", "XTS1", "Courtesy", "XTG1")
             Insert(connection, "FB_SUBGROUP", "XTS2", "Cleanliness", "XTG2")
+            Insert(connection, "FB_GROUP", "XTG3", "Doctor's Care")
+            Insert(connection, "FB_SUBGROUP", "XTS3", "Patient's Comfort", "XTG3")
             Insert(connection, "FB_FORM", "XTFI", "Inpatient Feedback", "I")
             Insert(connection, "FB_FORM", "XTFJ", "Discharge Feedback", "I")
             Insert(connection, "FB_FORM", "XTFO", "Outpatient Feedback", "O")
@@ -21,6 +23,7 @@ Public Class PSIReportViewTests
             Insert(connection, "FB_OPTION", "XTO2", "Room was clean", 2, "XTS2", "XTFI")
             Insert(connection, "FB_OPTION", "XTO3", "Doctor explained", 1, "XTS1", "XTFO")
             Insert(connection, "FB_OPTION", "XTO4", "Bathroom clean", 1, "XTS2", "XTFJ")
+            Insert(connection, "FB_OPTION", "XTO5", "Bed was comfortable", 1, "XTS3", "XTFI")
             AddEntry(connection, 0, "XTFI", #3/10/2003#, "XTO1", 80D, "XTO2", 60D)
             AddEntry(connection, 1, "XTFI", #3/12/2003#, "XTO1", 90D)
             AddEntry(connection, 2, "XTFI", #5/1/2003#, "XTO1", 70D)
@@ -28,6 +31,7 @@ Public Class PSIReportViewTests
             AddEntry(connection, 4, "XTFJ", #3/11/2003#, "XTO4", 30D)
             AddEntry(connection, 5, "XTFI", Date.Today, "XTO1", 55D)
             AddEntry(connection, 6, "XTFI", Date.Today.AddDays(1), "XTO1", 15D)
+            AddEntry(connection, 7, "XTFI", #6/2/2004#, "XTO5", 75D)
         End Using
     End Sub
 
@@ -73,6 +77,18 @@ Public Class PSIReportViewTests
         Assert.Equal(12, html.Split({"<dataset seriesName="}, StringSplitOptions.None).Length - 1)
         Assert.Contains("<dataset seriesName='March'><set value='85.00' /> <set value='45.00' /> </dataset>", html)
         Assert.Contains("<dataset seriesName='May'><set value='70.00' /> <set value='' /> </dataset>", html)
+    End Sub
+
+    <Fact>
+    Public Sub GroupAndSubGroupNamesWithAnApostropheAreShownInEveryView()
+        For Each query In {"Page=DEPTPSIREPORTVIEW&FromDate=01/06/2004&Todate=30/06/2004", "Page=YEARLYDEPTPSIREPORTVIEW&year=2004"}
+            Dim html = GetPage(query & "&TYPE=I&Group=..All..&Form=..All..&ViewMode=List")
+            Assert.Contains(">DOCTOR'S CARE</td>", html)
+            Assert.Contains(">PATIENT'S COMFORT</td>", html)
+            Assert.Contains(">Bed was comfortable</td>", html)
+            Dim chart = XDocument.Parse(ChartXml(GetPage(query & "&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph")))
+            Assert.Equal("PATIENT'S COMFORT", chart.<graph>.<categories>.<category>.@Label)
+        Next
     End Sub
 
     <Fact>
@@ -145,6 +161,11 @@ Public Class PSIReportViewTests
 
     Private Shared Function Summary(ByVal formName As String, ByVal count As Integer) As String
         Return "<td style='padding:5px;'>" & formName & "</td><td style='text-align:right; padding:5px;'>" & count & "</td>"
+    End Function
+
+    ''' <summary>The chart XML that the page hands to setXMLData, as the script reads it.</summary>
+    Private Shared Function ChartXml(ByVal html As String) As String
+        Return Text.RegularExpressions.Regex.Unescape(Text.RegularExpressions.Regex.Match(html, "chart\.setXMLData\( ""(.*?)"" \);").Groups(1).Value)
     End Function
 
     ''' <summary>The page's HTML with its line breaks taken out.</summary>
