@@ -218,7 +218,7 @@ Partial Class PF_PFDeptWisePSIReportView
         str_Scr = "<script type='text/javascript'>  "
         str_Scr = str_Scr & "FusionCharts.setCurrentRenderer('javascript');"
         str_Scr = str_Scr & "var chart = new FusionCharts('" & sChartType & "', 'ChartId_flash', '" & sWidth & "', '" & sHeight & "', '0', '1');"
-        str_Scr = str_Scr & "chart.setXMLData( """ & sXml & """ );"
+        str_Scr = str_Scr & "chart.setXMLData( """ & HttpUtility.JavaScriptStringEncode(sXml) & """ );"
         str_Scr = str_Scr & "chart.render('" & sDivId & "');"
         str_Scr = str_Scr & "</script>"
         str_final = str_Scr

@@ -58,7 +58,7 @@ Public Class PSIReportViewTests
     Public Sub DateRangeGraphHasOneCategoryPerSubGroupWithItsAverage()
         Dim html = GetPage("Page=DEPTPSIREPORTVIEW&FromDate=10/03/2003&Todate=12/03/2003&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph")
         Assert.Contains("<categories ><category Label='COURTESY'/><category Label='CLEANLINESS'/></categories>" &
-                        "<dataset seriesName='Patient Satisfaction Index'><set value='85.00' /> <set value='45.00' /> </dataset></graph>", html)
+                        "<dataset seriesName='Patient Satisfaction Index'><set value='85.00' /> <set value='45.00' /> </dataset></graph>", ChartXml(html))
         Assert.DoesNotContain("tblOpWaiting", html)
     End Sub
 
@@ -73,7 +73,7 @@ Public Class PSIReportViewTests
 
     <Fact>
     Public Sub YearlyGraphHasTwelveMonthlyDatasets()
-        Dim html = GetPage("Page=YEARLYDEPTPSIREPORTVIEW&year=2003&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph")
+        Dim html = ChartXml(GetPage("Page=YEARLYDEPTPSIREPORTVIEW&year=2003&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph"))
         Assert.Equal(12, html.Split({"<dataset seriesName="}, StringSplitOptions.None).Length - 1)
         Assert.Contains("<dataset seriesName='March'><set value='85.00' /> <set value='45.00' /> </dataset>", html)
         Assert.Contains("<dataset seriesName='May'><set value='70.00' /> <set value='' /> </dataset>", html)
