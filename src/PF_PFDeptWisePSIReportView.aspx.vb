@@ -143,7 +143,6 @@ Partial Class PF_PFDeptWisePSIReportView
                 End If
             End If
             output.AppendLine("</div>")
-            output.AppendLine("</div>")
             retString = output.ToString()
         Catch ex As Exception
             Dim gFun As New GenFunction()
@@ -201,7 +200,6 @@ Partial Class PF_PFDeptWisePSIReportView
                     output.AppendLine(GetChart("MSColumn2D", "100%", "250px", "divChart", singleFusionChart))
                 End If
             End If
-            output.AppendLine("</div>")
             output.AppendLine("</div>")
             retString = output.ToString()
         Catch ex As Exception
