@@ -414,7 +414,7 @@ Partial Class PF_PFDeptWisePSIReportView
                 Dim dtOpt As New DataTable
                 sb.AppendLine("    <table width='100%' border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblOpWaiting' >")
                 sb.AppendLine("<tr>")
-                sb.AppendLine("        <th  colspan='2';text-align: left;'  align='center'>Sub Group / Options</th>")
+                sb.AppendLine("        <th  colspan='2' style='text-align: left;'  align='center'>Sub Group / Options</th>")
                 sb.AppendLine("        <th style='width:4%;text-align: center;' align='center'>JAN</th>")
                 sb.AppendLine("        <th style='width:4%;text-align: center;' align='center'>FEB</th>")
                 sb.AppendLine("        <th style='width:4%;text-align: center;' align='center'>MAR</th>")
