@@ -315,7 +315,7 @@ Partial Class PF_PFDeptWisePSIReportView
                         dtsubGrp = dt_singleChart.Select("GRC_DESC='" & grdr.Item("GRC_DESC").ToString.Replace("'", "''") & "'", ("FBORDER ASC")).CopyToDataTable
                         If (Request("TYPE") = "I") Then
                             sb.AppendLine("<tr  style='background-color:#BDAEAE; font-weight:bold;  font-size:16px;'>")
-                            sb.AppendLine("<td  colspan='2'>" & CType(grdr.Item("GRC_DESC").ToString().ToUpper(), String) & "</td>")
+                            sb.AppendLine("<td  colspan='2'>" & grdr.Item("GRC_DESC").ToString().ToUpper() & "</td>")
                             sb.AppendLine("<td style='text-align:left;'>" & If(IsDBNull(dtsubGrp.Compute("AVG(PSI)", "")), "", Math.Round(dtsubGrp.Compute("AVG(PSI)", ""), 2)) & "</td>")
                             sb.AppendLine("</tr>")
                         End If
@@ -329,7 +329,7 @@ Partial Class PF_PFDeptWisePSIReportView
                                 If (Request("TYPE") = "I") Then
                                     sb.AppendLine("<tr  style='background-color:#dddddd; font-weight:bold; font-size:15px;'>")
                                     sb.AppendLine("<td> Sl# </td> ")
-                                    sb.AppendLine("<td >" & CType(subGrouprRow.Item("SGC_DESC").ToString().ToUpper(), String) & "</td>")
+                                    sb.AppendLine("<td >" & subGrouprRow.Item("SGC_DESC").ToString().ToUpper() & "</td>")
                                     sb.AppendLine("<td style='text-align:left;'>" & If(IsDBNull(dtOpt.Compute("AVG(PSI)", "")), "", Math.Round(dtOpt.Compute("AVG(PSI)", ""), 0)) & "</td>")
                                     sb.AppendLine("</tr>")
                                 End If
@@ -436,7 +436,7 @@ Partial Class PF_PFDeptWisePSIReportView
                         dtsubGrp = dt.Select("GRC_DESC='" & grpRow.Item("GRC_DESC").ToString.Replace("'", "''") & "'", ("FBORDER ASC")).CopyToDataTable
                         If (Request("TYPE") = "I") Then
                             sb.AppendLine("<tr  style='background-color:#BDAEAE; font-weight:bold;  font-size:16px;'>")
-                            sb.AppendLine("<td colspn='2' >" & CType(grpRow.Item("GRC_DESC").ToString().ToUpper(), String) & "</td>")
+                            sb.AppendLine("<td colspn='2' >" & grpRow.Item("GRC_DESC").ToString().ToUpper() & "</td>")
                             sb.AppendLine("<td colspan='13'></td>")
                             sb.AppendLine("</tr>")
                         End If
@@ -450,7 +450,7 @@ Partial Class PF_PFDeptWisePSIReportView
                                 If (Request("TYPE") = "I") Then
                                     sb.AppendLine("<tr  style='background-color:#dddddd; font-weight:bold; font-size:15px;'>")
                                     sb.AppendLine("<td> Sl# </td> ")
-                                    sb.AppendLine("<td colspn='1' >" & CType(subGrouprRow.Item("SGC_DESC").ToString().ToUpper(), String) & "</td>")
+                                    sb.AppendLine("<td colspn='1' >" & subGrouprRow.Item("SGC_DESC").ToString().ToUpper() & "</td>")
                                     sb.AppendLine("<td style='text-align:center;'>" & If(IsDBNull(dtOpt.Compute("AVG(JAN)", "")), "", Math.Round(dtOpt.Compute("AVG(JAN)", ""), 2)) & "</td>")
                                     sb.AppendLine("<td style='text-align:center;'>" & If(IsDBNull(dtOpt.Compute("AVG(FEB)", "")), "", Math.Round(dtOpt.Compute("AVG(FEB)", ""), 2)) & "</td>")
                                     sb.AppendLine("<td style='text-align:center;'>" & If(IsDBNull(dtOpt.Compute("AVG(MAR)", "")), "", Math.Round(dtOpt.Compute("AVG(MAR)", ""), 2)) & "</td>")
