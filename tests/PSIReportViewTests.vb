@@ -73,10 +73,10 @@ Public Class PSIReportViewTests
 
     <Fact>
     Public Sub YearlyGraphHasTwelveMonthlyDatasets()
-        Dim html = ChartXml(GetPage("Page=YEARLYDEPTPSIREPORTVIEW&year=2003&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph"))
-        Assert.Equal(12, html.Split({"<dataset seriesName="}, StringSplitOptions.None).Length - 1)
-        Assert.Contains("<dataset seriesName='March'><set value='85.00' /> <set value='45.00' /> </dataset>", html)
-        Assert.Contains("<dataset seriesName='May'><set value='70.00' /> <set value='' /> </dataset>", html)
+        Dim xml = ChartXml(GetPage("Page=YEARLYDEPTPSIREPORTVIEW&year=2003&TYPE=I&Group=..All..&Form=..All..&ViewMode=Graph"))
+        Assert.Equal(12, xml.Split({"<dataset seriesName="}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("<dataset seriesName='March'><set value='85.00' /> <set value='45.00' /> </dataset>", xml)
+        Assert.Contains("<dataset seriesName='May'><set value='70.00' /> <set value='' /> </dataset>", xml)
     End Sub
 
     <Fact>
